@@ -123,7 +123,7 @@ Module Module_SaveLoad
     '=======================================================================================
     '   Val_
     '=======================================================================================
-    Private Function Val_Double(l As String) As Double
+    Friend Function Val_Double(l As String) As Double
         ' Val only accepts "." as the decimal separator, while Save_INI writes NumericValue in the
         ' current culture, which may use ",". Example: "1,5" reads as 1.5.
         Return (Val(l.Replace(",", ".")))
