@@ -34,6 +34,7 @@ Public Class Form1
         Player.Load(Application.StartupPath & "\Sounds\" & cmb_WaveFiles.Text)
     End Sub
 
+    ' Hands the filter, echo and sound controls on to Effects and the player
     Private Sub Controls_Changed(sender As Object, e As EventArgs) Handles cmb_FilterType.SelectedIndexChanged,
             chk_FilterEnabled.CheckedChanged, tk_FilterFreq.ValueChanged, tk_FilterRes.ValueChanged, tk_FilterDrive.ValueChanged,
             chk_EchoEnabled.CheckedChanged, tk_EchoVolume.ValueChanged, tk_EchoFbk.ValueChanged, tk_EchoDelay.ValueChanged,

@@ -49,14 +49,14 @@ Friend Class Player
     End Sub
 
     Public Function Read(buffer() As Single, offset As Integer, count As Integer) As Integer Implements ISampleProvider.Read
-        Dim stereo = Me.Stereo, ch = If(stereo, 2, 1)
+        Dim two = Stereo, ch = If(two, 2, 1)
         Dim buf(count - 1) As Single
         SyncLock Me
             Dim s = Samples, last = s.Length - 1
             For i = 0 To If(last < 0, -1, count - ch) Step ch
                 Dim k = CInt(Math.Floor(Position)), f = CSng(Position - k)
                 Dim v = (s(k) * (1 - f) + s(Math.Min(k + 1, last)) * f) * If(Speed < 0, VolumeDw, VolumeUp)
-                If stereo Then
+                If two Then
                     buf(i) = v * Math.Min(1, 2 - 2 * Pan) : buf(i + 1) = v * Math.Min(1, 2 * Pan)
                 Else
                     buf(i) = v
@@ -72,7 +72,7 @@ Friend Class Player
                 End If
             Next
         End SyncLock
-        Fx.Synthesize(buf, stereo)
+        Fx.Synthesize(buf, two)
         Array.Copy(buf, 0, buffer, offset, count)
         Return count
     End Function
