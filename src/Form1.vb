@@ -6,10 +6,11 @@ Public Class Form1
     Friend Device As SoundDevice
     ' Slot values of the last tick
     Private LastIn, LastChange As Single
+    ' The wave files' folder beside the program
+    Private ReadOnly Sounds As String = Application.StartupPath & "\Sounds"
 
     Private Sub Form1_Load(sender As Object, e As EventArgs) Handles MyBase.Load
         Text = AppTitleAndVersion()
-        Dim Sounds = Application.StartupPath & "\Sounds"
         If Directory.Exists(Sounds) Then
             For Each f In Directory.GetFiles(Sounds, "*.wav") : cmb_WaveFiles.Items.Add(Path.GetFileName(f)) : Next
         End If
@@ -31,7 +32,7 @@ Public Class Form1
     End Sub
 
     Private Sub cmb_WaveFiles_SelectedIndexChanged(sender As Object, e As EventArgs) Handles cmb_WaveFiles.SelectedIndexChanged
-        Player.Load(Application.StartupPath & "\Sounds\" & cmb_WaveFiles.Text)
+        Player.Load(Sounds & "\" & cmb_WaveFiles.Text)
     End Sub
 
     ' Hands the filter, echo and sound controls on to Effects and the player
