@@ -49,6 +49,10 @@ Public Class SoundTests
             Assert.True(Level(15000) > 10 * Level(100))
             ' The pad's cross: frequency 0.3 across, resonance 0.5 up
             Assert.Equal(Color.Black.ToArgb, CType(.pbox_Filter.Image, Bitmap).GetPixel(CInt(0.3 * 83) + 8, CInt(0.5 * 83) + 8).ToArgb)
+            ' A pad of no height and no image yet, as in a minimized window, is left undrawn
+            .pbox_Filter.Image = Nothing : .pbox_Filter.Height = 0
+            .tk_FilterFreq.Value = 40
+            Assert.Null(.pbox_Filter.Image)
         End With
     End Sub
 
