@@ -18,7 +18,6 @@ Module Module_SaveLoad
     '=======================================================================================
     Friend Function AppTitleAndVersion(Optional ByVal Title As String = "") As String
         Dim S() As String
-        Dim TitleAndVersion As String
 
         ' An empty title falls back to the assembly name with underscores turned into spaces.
         If Title = "" Then
@@ -26,8 +25,7 @@ Module Module_SaveLoad
         End If
         S = Split(My.Application.Info.Version.ToString, ".")
 
-        TitleAndVersion = Title & " - V" & S(0) & "." & S(1)
-        AppTitleAndVersion = TitleAndVersion
+        AppTitleAndVersion = Title & " - V" & S(0) & "." & S(1)
 
     End Function
 #End Region
